@@ -37,7 +37,7 @@ Public Class frmMain
         Dim strNumSnowflakes As String, intNumSnowflakes As Integer
         ' Essai du chargement de l'image d'entête
         Try
-            imgCursor = Image.FromFile(".\Hand cursor (WC3-TFT) 32x32.bmp")
+            imgCursor = Image.FromFile("Hand cursor (WC3-TFT) 32x32.bmp")
             ' Equal low and high keys make only pure green (0,255,0) transparent in the cursor and
             ' background draws.
             imgAttrib_Transparent.SetColorKey( _
@@ -56,7 +56,7 @@ Public Class frmMain
         End Try
         ' Essai du chargement de l'image d'arrière-plan
         Try
-            imgBackground = Image.FromFile(".\Background.0.bmp")
+            imgBackground = Image.FromFile("Background.0.bmp")
         Catch ex As Exception
             MessageBox.Show( _
                 "ERROR : Background picture was ""Background.0.bmp"" was not found.", _
