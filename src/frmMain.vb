@@ -116,6 +116,7 @@ Public Class frmMain
         ' every dialog.
         Cursor.Hide()
         Try
+            Sound.Playback.cMusic.Create()
             BackgroundMusicStream = Bass.BASS_StreamCreateFile(".\Resident Evil - Seizure of Power.mp3", 0, 0, BASSFlag.BASS_SAMPLE_LOOP)
             Bass.BASS_ChannelPlay(BackgroundMusicStream, False)
         Catch ex As Exception
