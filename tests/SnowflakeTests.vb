@@ -6,7 +6,7 @@ Public Class SnowflakeTests
     <InlineData(790, 300, 10, 0, False)>
     <InlineData(400, 590, 0, 10, False)>
     <InlineData(400, 5, 0, -20, True)>
-    Public Sub MoveRetiresPastLeftRightAndBottomButNotTop(x As Integer, y As Integer, xSpd As Integer, ySpd As Integer, kept As Boolean)
+    Public Sub MoveRetiresPastLeftRightAndBottomButNotTop(ByVal x As Integer, ByVal y As Integer, ByVal xSpd As Integer, ByVal ySpd As Integer, ByVal kept As Boolean)
         Dim flake As New cSnowflake(5, x, y)
         flake.XSpd = xSpd
         flake.YSpd = ySpd
@@ -17,7 +17,7 @@ Public Class SnowflakeTests
     <InlineData(100, 1)>
     <InlineData(130, 90)>
     <InlineData(150, 0)>
-    Public Sub CollideGivesHitNearMissOrNothing(cursorX As Integer, expected As Integer)
+    Public Sub CollideGivesHitNearMissOrNothing(ByVal cursorX As Integer, ByVal expected As Integer)
         ' Size 3 at (100,100): a hit below (3+12)^2 = 225, then (d+1)/10 up to d = 2499.
         Dim flake As New cSnowflake(3, 100, 100)
         Assert.Equal(expected, flake.fnCollide(cursorX, 100))
