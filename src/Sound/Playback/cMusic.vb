@@ -25,11 +25,7 @@ Public Class cMusic
 
     Public Shared Sub Play(ByVal fileLocation As String, ByVal playmode As eAudioPlayMode)
         Bass.BASS_StreamFree(Stream)
-        If playmode = eAudioPlayMode.BackgroundLoop Then
-            Stream = Bass.BASS_StreamCreateFile(fileLocation, 0, 0, BASSFlag.BASS_SAMPLE_LOOP)
-        Else
-            Stream = Bass.BASS_StreamCreateFile(fileLocation, 0, 0, BASSFlag.BASS_DEFAULT)
-        End If
+        Stream = Bass.BASS_StreamCreateFile(fileLocation, 0, 0, If(playmode = eAudioPlayMode.BackgroundLoop, BASSFlag.BASS_SAMPLE_LOOP, BASSFlag.BASS_DEFAULT))
         Bass.BASS_ChannelPlay(Stream, False)
     End Sub
 
