@@ -173,8 +173,8 @@ Public Class frmMain
                     MXPos + CST_CURSOR_POS_OFFSET_X + CST_CURSOR_SIZE, _
                     MYPos + CST_CURSOR_POS_OFFSET_Y + CST_CURSOR_SIZE _
                 )
-                ' A return of 1 always means a hit. The smallest flake has Size 3, so a near miss
-                ' needs at least 225 squared pixels and scores at least (225+1)/10, about 23.
+                ' A return of 1 always means a hit. The smallest flake has Radius 2, so a near miss
+                ' needs at least 196 squared pixels and scores at least (196+1)/10, about 20.
                 If lngScore = 1 Then
                     Cursor.Show()
                     ' Stop the timer before the modal dialog. The dialog pumps messages, so Tick
@@ -207,6 +207,7 @@ Public Class frmMain
                             tmrLogic.Start()
                         Case Windows.Forms.DialogResult.No
                             Me.Close()
+                            Exit Sub
                         Case Windows.Forms.DialogResult.Cancel
                             Me.Hide()
                             sbDestroySnowflakes()
@@ -415,10 +416,10 @@ Public Class cSnowflake
     End Function
     Public Function fnCollide(ByVal MXPos As Integer, ByVal MYPos As Integer) As Integer
         ' (y - h)² + (x - k)² = r²
-        Dim intDist As Integer = (Me.XPos - MXPos) ^ 2 + (Me.YPos - MYPos) ^ 2
+        Dim intDist As Integer = (Me.XPos + Me.Radius - MXPos) ^ 2 + (Me.YPos + Me.Radius - MYPos) ^ 2
         ' The 12 matches CST_CURSOR_SIZE, the guide circle's radius. Distance is measured from
-        ' XPos/YPos, the top-left of the flake's drawn ellipse.
-        Dim intMinDist As Integer = (Me.Size + 12) ^ 2
+        ' the flake's centre, so a hit is the two circles touching.
+        Dim intMinDist As Integer = (Me.Radius + 12) ^ 2
         Dim lngScore As ULong = 0
         If intDist < intMinDist Then
             lngScore = 1
@@ -434,7 +435,7 @@ Public Class cSnowflake
             .XPos = 0
             .YPos = 0
             .XSpd = 0
-            .YPos = 0
+            .YSpd = 0
             .Size = 0
             .Radius = 0
         End With

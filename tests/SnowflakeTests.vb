@@ -18,8 +18,8 @@ Public Class SnowflakeTests
     <InlineData(130, 90)>
     <InlineData(150, 0)>
     Public Sub CollideGivesHitNearMissOrNothing(ByVal cursorX As Integer, ByVal expected As Integer)
-        ' Size 3 at (100,100): a hit below (3+12)^2 = 225, then (d+1)/10 up to d = 2499.
-        Dim flake As New cSnowflake(3, 100, 100)
+        ' Size 3, Radius 2, centre (100,100): a hit below (2+12)^2 = 196, then (d+1)/10 up to d = 2499.
+        Dim flake As New cSnowflake(3, 98, 98)
         Assert.Equal(expected, flake.fnCollide(cursorX, 100))
     End Sub
 End Class
