@@ -417,9 +417,9 @@ Public Class cSnowflake
     Public Function fnCollide(ByVal MXPos As Integer, ByVal MYPos As Integer) As Integer
         ' (y - h)² + (x - k)² = r²
         Dim intDist As Integer = (Me.XPos + Me.Radius - MXPos) ^ 2 + (Me.YPos + Me.Radius - MYPos) ^ 2
-        ' The 12 matches CST_CURSOR_SIZE, the guide circle's radius. Distance is measured from
-        ' the flake's centre, so a hit is the two circles touching.
-        Dim intMinDist As Integer = (Me.Radius + 12) ^ 2
+        ' CST_CURSOR_SIZE is the guide circle's radius. Distance is measured from the flake's
+        ' centre, so a hit is the two circles touching.
+        Dim intMinDist As Integer = (Me.Radius + frmMain.CST_CURSOR_SIZE) ^ 2
         Dim lngScore As ULong = 0
         If intDist < intMinDist Then
             lngScore = 1
