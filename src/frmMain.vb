@@ -366,8 +366,7 @@ Public Class frmMain
         End Select
     End Sub
     Private Function fnDotProduct(ByVal V1 As PointF, ByVal V2 As PointF) As Single
-        Dim result As Single = V1.X * V2.X + V1.Y * V2.Y
-        Return result
+        Return V1.X * V2.X + V1.Y * V2.Y
     End Function
     '\\
 End Class
@@ -389,7 +388,7 @@ Public Class cSnowflake
             .XPos = mXPos
             .YPos = mYPos
             ' Picks a random sign for YSpd, so a flake drifts up or down.
-            If CInt((Rnd() * 100 + 1)) Mod 2 = 0 Then
+            If CInt(Rnd() * 100 + 1) Mod 2 = 0 Then
                 ' Magnitude runs from 1 to 5+Size+1. For Size 3 that is 1..9 pixels per tick.
                 .YSpd = CInt(Rnd() * (frmMain.CST_SNOWFLAKES_SPEED_BASE_FACTOR + .Size) + 1)
             Else
