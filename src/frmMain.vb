@@ -211,21 +211,21 @@ Public Class frmMain
                         Case Windows.Forms.DialogResult.Cancel
                             Me.Hide()
                             sbDestroySnowflakes()
-                            Dim strNumSnowflakes2 As String, intNumSnowflakes As Integer
-                            strNumSnowflakes2 = NumSnowflakes.ToString()
-                            strNumSnowflakes2 = InputBox( _
+                            Dim strNumSnowflakes As String, intNumSnowflakes As Integer
+                            strNumSnowflakes = NumSnowflakes.ToString()
+                            strNumSnowflakes = InputBox( _
                                 "Nombre de flocons maximum [min=25, max=250]", _
                                 "pSnowDodge", _
-                                strNumSnowflakes2 _
+                                strNumSnowflakes _
                             )
                             ' Traitement du input des flocons
-                            If strNumSnowflakes2 = "" Then
+                            If strNumSnowflakes = "" Then
                                 Me.Close()
                                 End
                             End If
                             '    Essai du parsing
                             Try
-                                intNumSnowflakes = Val(strNumSnowflakes2)
+                                intNumSnowflakes = Val(strNumSnowflakes)
                             Catch ex As Exception
                                 intNumSnowflakes = CST_MIN_SNOWFLAKES
                             End Try
