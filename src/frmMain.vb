@@ -181,10 +181,10 @@ Public Class frmMain
                     ' would otherwise keep firing underneath it.
                     tmrLogic.Stop()
                     Select Case MessageBox.Show( _
-                        "TÉ MORT !" & Microsoft.VisualBasic.vbCrLf & _
-                        Microsoft.VisualBasic.vbCrLf & _
-                        "Recommencer = OUI" & Microsoft.VisualBasic.vbCrLf & _
-                        "Arrêter = NON" & Microsoft.VisualBasic.vbCrLf & _
+                        "TÉ MORT !" & vbCrLf & _
+                        vbCrLf & _
+                        "Recommencer = OUI" & vbCrLf & _
+                        "Arrêter = NON" & vbCrLf & _
                         "Recommencer avec nouveau nombre de flocons = ANNULER", _
                         "", _
                         MessageBoxButtons.YesNoCancel, _
